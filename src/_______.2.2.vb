@@ -1,0 +1,11 @@
+''' <summary>
+''' Raised when a read fails with an IOException or returns zero bytes.
+''' </summary>
+Public Class 通信切断の例外
+    Inherits 通信の例外
+
+    Public Sub New(ByVal メッセージ As String)
+        MyBase.New(メッセージ)
+    End Sub
+
+End Class

@@ -1,0 +1,28 @@
+Public Class 整数送信クラス
+
+    Private ストリーム As System.Net.Sockets.NetworkStream
+
+    Public Sub New(ByVal ストリーム As System.Net.Sockets.NetworkStream)
+        Me.ストリーム = ストリーム
+    End Sub
+
+    '4バイト整数
+    Public Sub Integer値を送信する(ByVal 整数値 As Integer)
+        ' BitConverter uses host byte order, giving 4 bytes for Integer and 8 for Long. The
+        ' receiver must use the same order.
+        Dim バッファ(4 - 1) As Byte
+        バッファ = BitConverter.GetBytes(整数値)
+
+        'データ本体送信
+        ストリーム.Write(バッファ, 0, バッファ.Length)
+    End Sub
+
+    Public Sub Long値を送信する(ByVal 整数値 As Long)
+        Dim バッファ(8 - 1) As Byte
+        バッファ = BitConverter.GetBytes(整数値)
+
+        'データ本体送信
+        ストリーム.Write(バッファ, 0, バッファ.Length)
+    End Sub
+
+End Class
