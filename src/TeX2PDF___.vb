@@ -181,7 +181,7 @@ Public Class TeX2PDFクラス
                     If Not IO.File.Exists(DVIファイルのパス) Then
                         Throw New コンパイルの例外("DVIの作成に失敗しました。")
                     End If
-                Case LaTeXエンジン Is 実行モードクラス.LuaLaTeX
+                Case LaTeXエンジン Is 実行モードクラス.LuaLaTeX OrElse LaTeXエンジン Is 実行モードクラス.XeLaTeX
                     If IO.File.Exists(PDFファイルのパス) Then
                         メッセージを出力する("PDFを作成しました。")
                     Else
