@@ -54,3 +54,30 @@ Module テスト補助
     End Function
 
 End Module
+
+Module サーバー補助
+
+    ''' <summary>
+    ''' 空きポートと作業フォルダーの保存期間を設定クラスでセーブしてから、サーバーを開始します。
+    ''' </summary>
+    Public Function サーバーを開始する(ByVal ポート番号 As Integer, Optional ByVal 保存期間 As Integer = 1440) As サーバークラス
+        既定の設定にする()
+        設定クラス.データ.ポート番号 = ポート番号
+        設定クラス.データ.作業フォルダーの保存期間 = 保存期間
+        設定クラス.セーブする()
+        Dim サーバー As New サーバークラス(AddressOf ログ)
+        サーバー.開始する()
+        Return サーバー
+    End Function
+
+    ''' <summary>
+    ''' \input{sub} する pLaTeX の文書と sub.tex を新しいフォルダーに作り、main.tex のパスを返します。
+    ''' </summary>
+    Public Function 文書を作る(ByVal 本文 As String) As String
+        Dim フォルダー As String = 新しいフォルダー()
+        File.WriteAllText(Path.Combine(フォルダー, "sub.tex"), "Hello")
+        File.WriteAllText(Path.Combine(フォルダー, "main.tex"), "\documentclass{article}" & vbLf & "\begin{document}" & vbLf & "\input{sub}" & 本文 & vbLf & "\end{document}" & vbLf)
+        Return Path.Combine(フォルダー, "main.tex")
+    End Function
+
+End Module
