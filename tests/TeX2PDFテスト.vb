@@ -1,5 +1,3 @@
-Imports System.Text
-
 Public Class TeX2PDFテスト
 
     Private ReadOnly メッセージ As New List(Of String)
@@ -8,12 +6,6 @@ Public Class TeX2PDFテスト
     Public Sub New()
         既定の設定にする()
     End Sub
-
-    Private Function TeXファイルを作る(ByVal 本文 As String, Optional ByVal 文字コード As Encoding = Nothing) As String
-        Dim TeXファイル As String = Path.Combine(新しいフォルダー(), "main.tex")
-        File.WriteAllText(TeXファイル, "\documentclass{article}" & vbLf & "\begin{document}" & vbLf & 本文 & vbLf & "\end{document}" & vbLf, If(文字コード, New UTF8Encoding(False)))
-        Return TeXファイル
-    End Function
 
     Private Function ビルドする(ByVal TeXファイル As String, ByVal ビルドオプション As String) As String
         Return New TeX2PDFクラス(AddressOf メッセージ.Add, AddressOf ログの行.Add).実行する(TeXファイル, ビルドオプション)
@@ -25,7 +17,7 @@ Public Class TeX2PDFテスト
     <InlineData("lualatex")>
     <InlineData("xelatex")>
     Public Sub 各エンジンでPDFを作る(ByVal エンジン As String)
-        Dim TeXファイル As String = TeXファイルを作る("Hello")
+        Dim TeXファイル As String = 文書を作る("Hello")
 
         Dim PDFファイル As String = ビルドする(TeXファイル, "engine=" & エンジン & ",")
 
@@ -36,7 +28,7 @@ Public Class TeX2PDFテスト
 
     <Fact>
     Public Sub 警告の表示と繰り返し()
-        Dim TeXファイル As String = TeXファイルを作る("\ref{none}")
+        Dim TeXファイル As String = 文書を作る("\ref{none}")
 
         ビルドする(TeXファイル, "engine=pLaTeX,warning=1,repeat=2,")
 
@@ -47,7 +39,7 @@ Public Class TeX2PDFテスト
 
     <Fact>
     Public Sub EUCのファイルを既定のエンジンでビルドする()
-        Dim TeXファイル As String = TeXファイルを作る("日本語", Encoding.GetEncoding(51932))
+        Dim TeXファイル As String = 文書を作る("日本語", Encoding.GetEncoding(51932))
 
         Dim PDFファイル As String = ビルドする(TeXファイル, "kanji=euc,")
 
@@ -59,7 +51,7 @@ Public Class TeX2PDFテスト
     <Fact>
     Public Sub 正しいパスワードでだけ外部コマンドを許す()
         設定クラス.データ.パスワード = "pw"
-        Dim TeXファイル As String = TeXファイルを作る("\immediate\write18{touch made}x")
+        Dim TeXファイル As String = 文書を作る("\immediate\write18{touch made}x")
         Dim 作られるファイル As String = Path.Combine(Path.GetDirectoryName(TeXファイル), "made")
 
         ビルドする(TeXファイル, "shellpw=wrong,")
@@ -73,14 +65,14 @@ Public Class TeX2PDFテスト
     Public Sub 許可されていないエンジン()
         設定クラス.データ.許可するLaTeXエンジン = "pLaTeX,upLaTeX"
 
-        Dim 例外 = Assert.Throws(Of コンパイルの例外)(Sub() ビルドする(TeXファイルを作る("x"), "engine=xelatex,"))
+        Dim 例外 = Assert.Throws(Of コンパイルの例外)(Sub() ビルドする(文書を作る("x"), "engine=xelatex,"))
 
         Assert.Contains("XeLaTeX", 例外.Message)
     End Sub
 
     <Fact>
     Public Sub LaTeXのエラーを行番号つきで伝える()
-        Dim TeXファイル As String = TeXファイルを作る("\undefinedcommand")
+        Dim TeXファイル As String = 文書を作る("\undefinedcommand")
 
         Assert.Throws(Of コンパイルの例外)(Sub() ビルドする(TeXファイル, "engine=platex,"))
 
@@ -91,21 +83,21 @@ Public Class TeX2PDFテスト
     <Fact>
     Public Sub 出力がなければ例外()
         ' ページのない文書では、DVIもPDFもできない。
-        Dim 例外 = Assert.Throws(Of コンパイルの例外)(Sub() ビルドする(TeXファイルを作る(""), "engine=platex,"))
+        Dim 例外 = Assert.Throws(Of コンパイルの例外)(Sub() ビルドする(文書を作る(""), "engine=platex,"))
         Assert.Equal("DVIの作成に失敗しました。", 例外.Message)
-        例外 = Assert.Throws(Of コンパイルの例外)(Sub() ビルドする(TeXファイルを作る(""), "engine=xelatex,"))
+        例外 = Assert.Throws(Of コンパイルの例外)(Sub() ビルドする(文書を作る(""), "engine=xelatex,"))
         Assert.Equal("PDFの作成に失敗しました。", 例外.Message)
 
         ' dvipdfmxの代わりに何もしないコマンドを使うと、PDFができない。
         コマンドクラス.dvipdfmx.命令 = "true"
-        Assert.Throws(Of ビルドの例外)(Sub() ビルドする(TeXファイルを作る("x"), "engine=platex,"))
+        Assert.Throws(Of ビルドの例外)(Sub() ビルドする(文書を作る("x"), "engine=platex,"))
     End Sub
 
     <Fact>
     Public Sub 起動できないコマンド()
         コマンドクラス.pLaTeX.命令 = "no-such-latex"
 
-        Assert.Throws(Of プロセスの例外)(Sub() ビルドする(TeXファイルを作る("x"), ""))
+        Assert.Throws(Of プロセスの例外)(Sub() ビルドする(文書を作る("x"), ""))
     End Sub
 
 End Class

@@ -14,7 +14,7 @@ Public Class クライアントテスト
     <Fact>
     Public Sub クライアントプログラムでビルドする()
         サーバー = サーバーを開始する(ポート番号)
-        Dim TeXファイル As String = 文書を作る("")
+        Dim TeXファイル As String = 文書を作る("\input{sub}")
         Dim 開始情報 As New ProcessStartInfo("mono", String.Format("""{0}"" 127.0.0.1 {1} ""{2}"" upload=sub.tex", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TcpTeXClient.exe"), ポート番号, TeXファイル))
         開始情報.UseShellExecute = False
         開始情報.RedirectStandardOutput = True
@@ -31,7 +31,7 @@ Public Class クライアントテスト
 
     Private Sub クライアントで実行する()
         Dim クライアント As New クライアントクラス(Sub() メッセージ.Clear(), AddressOf メッセージ.Add, AddressOf 終了を通知する, AddressOf ログ)
-        クライアント.実行する("127.0.0.1", ポート番号, 文書を作る(""), "")
+        クライアント.実行する("127.0.0.1", ポート番号, 文書を作る("\input{sub}"), "")
         Assert.True(終了.WaitOne(30000))
     End Sub
 

@@ -14,7 +14,7 @@ Public Class サーバーテスト
     ''' クライアントのように通信クラスでやり取りし、最後に受けた識別を返します。
     ''' </summary>
     Private Function セッションする(ByVal バージョン As String, ByVal 本文 As String) As 識別クラス.識別値
-        Dim TeXファイル As String = 文書を作る(本文)
+        Dim TeXファイル As String = 文書を作る("\input{sub}" & 本文)
         Using クライアント As New TcpClient("127.0.0.1", ポート番号)
             Dim 通信 As New 通信クラス(クライアント.GetStream(), AddressOf ログ)
             通信.識別を送信する(識別クラス.識別値.Version)

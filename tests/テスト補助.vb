@@ -71,12 +71,12 @@ Module サーバー補助
     End Function
 
     ''' <summary>
-    ''' \input{sub} する pLaTeX の文書と sub.tex を新しいフォルダーに作り、main.tex のパスを返します。
+    ''' 本文だけの文書 main.tex と、それが \input{sub} できる sub.tex を新しいフォルダーに作り、main.tex のパスを返します。
     ''' </summary>
-    Public Function 文書を作る(ByVal 本文 As String) As String
+    Public Function 文書を作る(ByVal 本文 As String, Optional ByVal 文字コード As Text.Encoding = Nothing) As String
         Dim フォルダー As String = 新しいフォルダー()
         File.WriteAllText(Path.Combine(フォルダー, "sub.tex"), "Hello")
-        File.WriteAllText(Path.Combine(フォルダー, "main.tex"), "\documentclass{article}" & vbLf & "\begin{document}" & vbLf & "\input{sub}" & 本文 & vbLf & "\end{document}" & vbLf)
+        File.WriteAllText(Path.Combine(フォルダー, "main.tex"), "\documentclass{article}" & vbLf & "\begin{document}" & vbLf & 本文 & vbLf & "\end{document}" & vbLf, If(文字コード, New Text.UTF8Encoding(False)))
         Return Path.Combine(フォルダー, "main.tex")
     End Function
 
