@@ -53,10 +53,6 @@ Module テスト補助
         Return 組
     End Function
 
-End Module
-
-Module サーバー補助
-
     ''' <summary>
     ''' 空きポートと作業フォルダーの保存期間を設定クラスでセーブしてから、サーバーを開始します。
     ''' </summary>
