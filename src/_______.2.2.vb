@@ -1,5 +1,5 @@
 ''' <summary>
-''' Raised when a read fails with an IOException or returns zero bytes.
+''' Raised when a read or write fails with an IOException, or a read returns zero bytes.
 ''' </summary>
 Public Class 通信切断の例外
     Inherits 通信の例外

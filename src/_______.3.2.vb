@@ -14,7 +14,11 @@ Public Class 整数送信クラス
         バッファ = BitConverter.GetBytes(整数値)
 
         'データ本体送信
-        ストリーム.Write(バッファ, 0, バッファ.Length)
+        Try
+            ストリーム.Write(バッファ, 0, バッファ.Length)
+        Catch ex As System.IO.IOException
+            Throw New 通信切断の例外("通信相手に切断されました。")
+        End Try
     End Sub
 
     Public Sub Long値を送信する(ByVal 整数値 As Long)
@@ -22,7 +26,11 @@ Public Class 整数送信クラス
         バッファ = BitConverter.GetBytes(整数値)
 
         'データ本体送信
-        ストリーム.Write(バッファ, 0, バッファ.Length)
+        Try
+            ストリーム.Write(バッファ, 0, バッファ.Length)
+        Catch ex As System.IO.IOException
+            Throw New 通信切断の例外("通信相手に切断されました。")
+        End Try
     End Sub
 
 End Class

@@ -17,7 +17,11 @@ Public Class 識別送信クラス
         Dim バッファ() As Byte = System.Text.Encoding.ASCII.GetBytes(識別文字列)
 
         'データ本体送信
-        ストリーム.Write(バッファ, 0, バッファ.Length)
+        Try
+            ストリーム.Write(バッファ, 0, バッファ.Length)
+        Catch ex As System.IO.IOException
+            Throw New 通信切断の例外("通信相手に切断されました。")
+        End Try
 
         ストリーム.Flush()
     End Sub

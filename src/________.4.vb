@@ -21,7 +21,11 @@ Public Class 文字列送信クラス
         データ長送信クラス.Integer値を送信する(データ長はInteger値)
 
         'データ本体送信
-        ストリーム.Write(バッファ, 0, バッファ.Length)
+        Try
+            ストリーム.Write(バッファ, 0, バッファ.Length)
+        Catch ex As System.IO.IOException
+            Throw New 通信切断の例外("通信相手に切断されました。")
+        End Try
 
         ストリーム.Flush()
     End Sub

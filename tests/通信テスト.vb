@@ -57,6 +57,12 @@ Public Class 通信テスト
         Assert.Equal(識別クラス.識別値.Build, 受信.識別を受信する())
         Assert.Throws(Of 通信切断の例外)(Sub() 受信.文字列を受信する())
         Assert.Throws(Of 通信切断の例外)(Sub() 受信.識別を受信する())
+        ' 閉じた相手への送信も、いずれ通信切断の例外になる。
+        Assert.Throws(Of 通信切断の例外)(Sub()
+                                           For i As Integer = 1 To 100
+                                               受信.メッセージを送信する("")
+                                           Next
+                                       End Sub)
     End Sub
 
     <Fact>
