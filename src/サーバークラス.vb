@@ -175,17 +175,14 @@ Public Class サーバークラス
 
             Dim TeXのルートファイルのパス As String = Nothing
 
-            ' Steps:
             Do
                 Try
-                    ' s1. 識別子を受信
+                    ' 識別子を受信
                     ログを出力する("識別値の受信を待機しています...")
                     Dim 受信した識別値 As 識別クラス.識別値 = tc.識別を受信する()
                     Select Case 受信した識別値
 
                         Case 識別クラス.識別値.Version
-                            ' Step 1: Received CMD_VERSION
-                            '   s1.1. 受信 Version
                             Dim 受信した文字列 As String = tc.文字列を受信する()
 
                             If バージョンチェッククラス.合格か(受信した文字列) Then
@@ -196,17 +193,12 @@ Public Class サーバークラス
                             End If
 
                         Case 識別クラス.識別値.[File]
-                            ' Step 2: Received CMD_FILE
-                            '   s2.1. 受信する
                             tc.ファイルを受信する(作業フォルダーのパス)
 
                         Case 識別クラス.識別値.Source
-                            ' Step 3: Received CMD_ROOTFILE
-                            '   s3.1. 受信する
                             TeXのルートファイルのパス = tc.ファイルを受信する(作業フォルダーのパス)
 
                         Case 識別クラス.識別値.Build
-                            ' Step 4: Received CMD_BUILD
                             Dim BuildOptions As String = tc.文字列を受信する()
 
                             Dim PDFルートファイルのパス As String
