@@ -199,12 +199,12 @@ Public Class サーバークラス
                             TeXのルートファイルのパス = tc.ファイルを受信する(作業フォルダーのパス)
 
                         Case 識別クラス.識別値.Build
-                            Dim BuildOptions As String = tc.文字列を受信する()
+                            Dim ビルドオプション As String = tc.文字列を受信する()
 
                             Dim PDFルートファイルのパス As String
                             Try
-                                Dim optBuilder As New TeX2PDFクラス(AddressOf tc.メッセージを送信する, ログを出力する)
-                                PDFルートファイルのパス = optBuilder.実行する(TeXのルートファイルのパス, BuildOptions)
+                                Dim TeX2PDF As New TeX2PDFクラス(AddressOf tc.メッセージを送信する, ログを出力する)
+                                PDFルートファイルのパス = TeX2PDF.実行する(TeXのルートファイルのパス, ビルドオプション)
                             Catch ex As TeX2PDFの例外
                                 tc.識別を送信する(識別クラス.識別値.[Error])
                                 tc.文字列を送信する(ex.Message)
