@@ -23,9 +23,9 @@ Public Class 文字コードクラス
     Public Shared ReadOnly Property kanji名から判定する(kanji名 As String) As 文字コードクラス
         Get
 
-            For Each 文字列 As 文字コードクラス In 文字コードの列挙
-                If kanji名.ToLower = 文字列.kanji名.ToLower Then
-                    Return 文字列
+            For Each 文字コード As 文字コードクラス In 文字コードの列挙
+                If kanji名.ToLower = 文字コード.kanji名.ToLower Then
+                    Return 文字コード
                 End If
             Next
 
@@ -40,11 +40,8 @@ Public Class 文字コードクラス
         End Get
     End Property
 
-    ''' <summary>
-    ''' The LaTeX name is stored as kanji名, which is the name matched by kanji名から判定する.
-    ''' </summary>
-    Public Sub New(LaTeX名 As String, Encoding As Text.Encoding)
-        Me.kanji名 = LaTeX名
+    Public Sub New(kanji名 As String, Encoding As Text.Encoding)
+        Me.kanji名 = kanji名
         Me.Encoding = Encoding
     End Sub
 
