@@ -10,8 +10,7 @@ Public Class 整数送信クラス
     Public Sub Integer値を送信する(ByVal 整数値 As Integer)
         ' BitConverter uses host byte order, giving 4 bytes for Integer and 8 for Long. The
         ' receiver must use the same order.
-        Dim バッファ(4 - 1) As Byte
-        バッファ = BitConverter.GetBytes(整数値)
+        Dim バッファ() As Byte = BitConverter.GetBytes(整数値)
 
         'データ本体送信
         Try
@@ -22,8 +21,7 @@ Public Class 整数送信クラス
     End Sub
 
     Public Sub Long値を送信する(ByVal 整数値 As Long)
-        Dim バッファ(8 - 1) As Byte
-        バッファ = BitConverter.GetBytes(整数値)
+        Dim バッファ() As Byte = BitConverter.GetBytes(整数値)
 
         'データ本体送信
         Try
