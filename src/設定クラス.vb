@@ -68,7 +68,7 @@ Public Class 設定クラス
 
         '既定値をセット
         Public Sub New()
-            ポート番号 = 57012
+            ポート番号 = 共通クラス.既定のポート番号
             パスワード = ""
             許可するLaTeXエンジン = "pLaTeX,upLaTeX,LuaLaTeX,XeLaTeX"
             既定のLaTeXエンジン = "pLaTeX"
