@@ -57,7 +57,7 @@ Public Class ファイル受信クラス
         Catch e As Exception
             ' Disconnects raised in the loop are caught here too, so callers see ファイル受信の例外, not
             ' 通信切断の例外.
-            Throw New TcpTeXLibrary.ファイル受信の例外("ファイルの受信または保存時のエラーです。" & e.Message)
+            Throw New ファイル受信の例外("ファイルの受信または保存時のエラーです。" & e.Message)
         End Try
 
         Return 保存先のパス & "\" & 保存するファイル名

@@ -27,7 +27,7 @@ Public Class ファイル送信クラス
                 ' ends.
                 Dim ファイル長はLong As Long = 送信するファイルのストリーム.Length
 
-                Dim ファイル長送信クラス As New TcpTeXLibrary.整数送信クラス(ストリーム)
+                Dim ファイル長送信クラス As New 整数送信クラス(ストリーム)
                 ファイル長送信クラス.Long値を送信する(ファイル長はLong)
 
                 Dim buffer(4096 - 1) As Byte '4096 = 4KB
@@ -50,7 +50,7 @@ Public Class ファイル送信クラス
         Catch e As Exception
             ' Any error here, including a missing file, surfaces as ファイル送信の例外 with the inner
             ' message appended.
-            Throw New TcpTeXLibrary.ファイル送信の例外("ファイルの読み込みまたは送信時のエラーです。" & e.Message)
+            Throw New ファイル送信の例外("ファイルの読み込みまたは送信時のエラーです。" & e.Message)
         End Try
 
     End Sub

@@ -23,7 +23,7 @@ Public Class 識別受信クラス
                 受信バイト数 = ストリーム.Read(バッファ, 0, Math.Min(バッファサイズ - 受信済みバイト数, バッファ.Length))
             Catch ex As System.IO.IOException
                 '通信切断の例外
-                Throw New TcpTeXLibrary.通信切断の例外("通信相手に切断されました。")
+                Throw New 通信切断の例外("通信相手に切断されました。")
             End Try
 
             受信済みバイト数 += 受信バイト数
@@ -31,7 +31,7 @@ Public Class 識別受信クラス
             ' A Read returning 0 means the peer closed the connection.
             If 受信バイト数 = 0 Then
                 '通信が切断されたならば、通信切断の例外
-                Throw New TcpTeXLibrary.通信切断の例外("通信相手に切断されました。")
+                Throw New 通信切断の例外("通信相手に切断されました。")
             End If
 
             '今回受信した部分をもって * 文字列化
@@ -42,7 +42,7 @@ Public Class 識別受信クラス
         Dim 識別値 As 識別クラス.識別値 = 識別クラス.識別値に変換する(識別文字列)
         ' Unknown never reaches the caller; it is raised with the received text.
         If 識別値 = 識別クラス.識別値.Unknown Then
-            Throw New TcpTeXLibrary.識別の例外(String.Format("不正な識別値""{0}""を受信しました。", 識別文字列))
+            Throw New 識別の例外(String.Format("不正な識別値""{0}""を受信しました。", 識別文字列))
         End If
         '受信完了なら、最終的な文字列を返す
         Return 識別値
