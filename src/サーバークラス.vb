@@ -148,7 +148,7 @@ Public Class サーバークラス
     ''' <remarks></remarks>
     Private Sub 通信する(ByVal obj As Object)
         'コールバックされたときの引数objは、ListenerのAcceptTcpClientの戻り値をキャストする
-        Dim tcpClient As TcpClient = (CType(obj, スレッド引数クラス)).TCPクライアント
+        Dim tcpClient As TcpClient = CType(obj, スレッド引数クラス).TCPクライアント
 
         'NetworkStreamを取得する
         Dim ns As NetworkStream = tcpClient.GetStream()

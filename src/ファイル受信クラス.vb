@@ -38,7 +38,7 @@ Public Class ファイル受信クラス
                     ' cannot overflow because the cap is at most 256.
                     Try
                         '未受信の分割された部分を受信する
-                        受信バイト数 = ストリーム.Read(buffer, 0, CInt(Math.Min(ファイルサイズ - receivedSize, CLng(buffer.Length))))
+                        受信バイト数 = ストリーム.Read(buffer, 0, CInt(Math.Min(ファイルサイズ - receivedSize, buffer.Length)))
                     Catch ex As System.IO.IOException
                         '通信切断の例外
                         Throw New 通信切断の例外("通信相手に切断されました。")

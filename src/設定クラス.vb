@@ -144,7 +144,7 @@ Public Class 設定クラス
         Try
             'XMLファイルから読み込む
             Using sr As XmlReader = XmlReader.Create(データファイルのフルパス名)
-                データの控え = CType((New DataContractSerializer(GetType(データクラス)).ReadObject(sr)), データクラス)
+                データの控え = CType(New DataContractSerializer(GetType(データクラス)).ReadObject(sr), データクラス)
             End Using
 
             '改行コードを統一する
